@@ -1,0 +1,85 @@
+Public Class UC_PthSel
+    Event FldrChg()
+    Private Sub Scr_Mdo()
+        ' Sets the open button by text length alone, so a text change can enable it even while
+        ' Enabled is False.
+        cmdAbrFldr.Enabled = txtFldr.Text.Length > 0
+    End Sub
+    Private Sub Fldr_Cre(ByVal Fldr As String)
+        Try
+            System.IO.Directory.CreateDirectory(Fldr)
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+    Private Sub cmdAbrFldr_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAbrFldr.Click
+        Dim Shl As New Process
+        With Shl.StartInfo
+            .FileName = txtFldr.Text
+            .UseShellExecute = True
+        End With
+        Shl.Start()
+    End Sub
+    Dim _Fldr As String
+    Private Sub cmdCmbFldr_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCmbFldr.Click
+        Dim FldrBrsDlg As New System.Windows.Forms.FolderBrowserDialog
+        ' Opens the dialog at the last folder set or chosen. Text typed by hand is never copied
+        ' into _Fldr.
+        FldrBrsDlg.SelectedPath = _Fldr
+        FldrBrsDlg.ShowNewFolderButton = True
+        Dim SelDlg As DialogResult = FldrBrsDlg.ShowDialog
+        If SelDlg = Windows.Forms.DialogResult.OK Then
+            _Fldr = FldrBrsDlg.SelectedPath
+            txtFldr.Text = _Fldr
+            RaiseEvent FldrChg()
+        End If
+    End Sub
+    Property SelPth() As String
+        Get
+            Return _Fldr
+        End Get
+        Set(ByVal Fldr As String)
+            _Fldr = Fldr
+            txtFldr.Text = _Fldr
+        End Set
+    End Property
+    Private _Enabled As Boolean
+    Property Enabled() As Boolean
+        Get
+            Return _Enabled
+        End Get
+        Set(ByVal Val As Boolean)
+            _Enabled = Val
+            txtFldr.Enabled = _Enabled
+            cmdAbrFldr.Enabled = _Enabled
+            cmdCmbFldr.Enabled = _Enabled
+        End Set
+    End Property
+    Private Sub txtFldr_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtFldr.Validated
+        If txtFldr.Text = String.Empty Then Exit Sub
+        Dim Msg As String = String.Format("La carpeta {0}, no existe. ¿Desea crearla?", txtFldr.Text)
+        Dim Res As MsgBoxResult
+
+        If Not System.IO.Directory.Exists(txtFldr.Text) Then
+            ' The styles add up: AbortRetryIgnore 2 + OkCancel 1 + Question 32 = 35, which is
+            ' YesNoCancel with Question, so Yes is a possible answer.
+            Res = MsgBox(Msg, MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.Question + MsgBoxStyle.OkCancel, txtFldr.Text)
+            If Res = MsgBoxResult.Yes Then
+                Fldr_Cre(txtFldr.Text)
+            End If
+        End If
+        ' Raised whether or not the folder exists or was created, including after No or Cancel.
+        RaiseEvent FldrChg()
+    End Sub
+    Sub New()
+
+        InitializeComponent()
+        Enabled = True
+        ToolTip1.SetToolTip(cmdAbrFldr, "Abrir carpeta")
+        ToolTip1.SetToolTip(cmdCmbFldr, "Cambiar carpeta")
+    End Sub
+
+    Private Sub txtFldr_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtFldr.TextChanged
+        Scr_Mdo()
+    End Sub
+End Class
