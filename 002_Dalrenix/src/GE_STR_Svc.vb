@@ -51,6 +51,7 @@ Public Class GE_STR_Svc
         'GE_STR_Svc
         '
         Me.ServiceName = "GE_STR_Svc"
+        Me.CanPauseAndContinue = True
         CType(Me.EvntLog, System.ComponentModel.ISupportInitialize).EndInit()
 
     End Sub
