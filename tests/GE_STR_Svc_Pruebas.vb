@@ -1,0 +1,124 @@
+Imports System.Threading
+Imports Dalrenix.Tests.Entorno
+
+<Collection("STR")>
+Public Class GE_STR_Svc_Pruebas
+
+    'GE_STR_Svc.exe bajo mono-service, con su registro de eventos en la carpeta Log
+    Private Function Svc_Ini(ByVal Log As String) As Process
+        Dim Ini As New ProcessStartInfo("mono-service", String.Format("--no-daemon -l:{0}/svc.lock GE_STR_Svc.exe", Log))
+        Ini.WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory
+        Ini.UseShellExecute = False
+        Ini.EnvironmentVariables("MONO_EVENTLOG_TYPE") = "local:" & Log
+        Return Process.Start(Ini)
+    End Function
+
+    Private Function Log_Txt(ByVal Log As String) As String
+        Return String.Join(vbLf, Directory.GetFiles(Log, "*.log", SearchOption.AllDirectories).Select(AddressOf Leer))
+    End Function
+
+    Private Sub Senal(ByVal Svc As Process, ByVal Sen As String)
+        Process.Start("kill", String.Format("-{0} {1}", Sen, Svc.Id)).WaitForExit()
+    End Sub
+
+    <Fact>
+    Sub Arranca_con_la_configuracion_que_guardo_el_panel()
+        Dim Bas As String = Tmp(), Log As String = Tmp()
+        Using Frm As New STR_Ctl
+            Frm.Show()
+            Mbr(Frm, "txtIdFte").Text = "GS01"
+            Mbr(Frm, "txtURLSrv").Text = "http://127.0.0.1:8085/"
+            Mbr(Frm, "psFldrBas").SelPth = Bas
+            Mbr(Frm, "upMin").Value = 5
+            Mbr(Frm, "toolGrdCfg").PerformClick()
+            Assert.Equal("Configuración guardada.", Mbr(Frm, "lblMsg").Text)
+        End Using
+
+        Dim Svc As Process = Svc_Ini(Log)
+        Try
+            Assert.True(Esperar(Function() Log_Txt(Log).Contains("STR Servicio Iniciado")))
+            Assert.Contains(String.Format("Parámetros: GS01, {0}, 180000, http://127.0.0.1:8085/", Bas), Log_Txt(Log))
+            For Each Sub_ In {"BAK", "OUT", "TMP"}
+                Assert.True(Directory.Exists(Path.Combine(Bas, Sub_)), Sub_)
+            Next
+        Finally
+            Svc.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Sub Envia_lo_que_llega_a_OUT_y_atiende_pausa_continuar_y_detener()
+        Dim Bas As String = Tmp(), Log As String = Tmp()
+        Dim Rec As String = Path.Combine(SrvFldr, "SV02")
+        Cfg_Grd("SV02", Bas)
+        Dim Svc As Process = Svc_Ini(Log)
+        Try
+            Assert.True(Esperar(Function() Log_Txt(Log).Contains("STR Servicio Iniciado")))
+            File.WriteAllText(Path.Combine(Bas, "OUT", "uno.txt"), "uno")
+            File.WriteAllText(Path.Combine(Bas, "OUT", "dos.txt"), "dos")
+
+            'El servidor recibe el zip con los dos y lo descomprime en la carpeta del ID
+            Assert.True(Esperar(Function() File.Exists(Path.Combine(Rec, "uno.txt")) AndAlso File.Exists(Path.Combine(Rec, "dos.txt"))))
+            Dim Zip As String = Path.GetFileName(Assert.Single(Directory.GetFiles(Path.Combine(Bas, "BAK"))))
+            Assert.Matches("^SV02_Env_\d{8}_\d{6}\.zip$", Zip)
+            Assert.True(File.Exists(Path.Combine(SrvFldr, "Recibidos", Zip)))
+            Assert.Empty(Directory.GetFiles(Path.Combine(Bas, "TMP")))
+            Assert.Empty(Directory.GetFiles(Path.Combine(Bas, "OUT")))
+
+            Senal(Svc, "USR1")
+            Assert.True(Esperar(Function() Log_Txt(Log).Contains("STR Servicio Pausa")))
+            File.WriteAllText(Path.Combine(Bas, "OUT", "tres.txt"), "tres")
+            Thread.Sleep(8000)
+            Assert.True(File.Exists(Path.Combine(Bas, "OUT", "tres.txt")))
+
+            Senal(Svc, "USR2")
+            Assert.True(Esperar(Function() File.Exists(Path.Combine(Rec, "tres.txt"))))
+
+            Senal(Svc, "TERM")
+            Assert.True(Svc.WaitForExit(10000))
+            Assert.Contains("STR Servicio Detenido", Log_Txt(Log))
+        Finally
+            If Not Svc.HasExited Then Svc.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Sub El_aviso_de_fuente_activa_llega_a_MsgGrd()
+        Cfg_Grd("SV03", Tmp())
+        Using Svc As New GE_STR_Svc
+            Llamar(Svc, "_TmrNtf_Elapsed", Nothing, Nothing)
+            Assert.True(Esperar(Function() Leer(Path.Combine(SrvFldr, "MsgGrd.log")).Contains(
+                String.Join(vbTab, "SV03", "2000", "Fuente activa SV03."))))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub Un_envio_fallido_queda_en_TMP_y_el_reenvio_lo_manda()
+        'Como bajo el servicio: sin contexto que reciba el fin de los envíos
+        SynchronizationContext.SetSynchronizationContext(Nothing)
+        Dim Bas As String = Tmp(), Tmp_ As String = Path.Combine(Bas, "TMP")
+        Cfg_Grd("SV04", Bas)
+        Using Svc As New GE_STR_Svc
+            File.WriteAllText(Path.Combine(Bas, "OUT", "uno.txt"), "uno")
+            File.WriteAllText(Path.Combine(Bas, "OUT", "dos.txt"), "dos")
+
+            Lsn.Close()
+            Try
+                Llamar(Svc, "_TmrHro_Elapsed", Nothing, Nothing)
+                Thread.Sleep(3000)
+            Finally
+                Lsn = STR_Srv.Srv_Ini(SrvFldr)
+            End Try
+            Assert.True(File.Exists(Path.Combine(Tmp_, "uno.txt")))
+            Assert.True(File.Exists(Path.Combine(Tmp_, "dos.txt")))
+            Assert.Single(Directory.GetFiles(Tmp_, "SV04_Env_*.zip"))
+            Assert.Empty(Directory.GetFiles(Path.Combine(Bas, "BAK")))
+
+            'Cada 10 minutos: los zip que quedaron en TMP se envían de nuevo
+            Llamar(Svc, "_TmrChkEnv_Elapsed", Nothing, Nothing)
+            Assert.True(Esperar(Function() File.Exists(Path.Combine(SrvFldr, "SV04", "uno.txt")) AndAlso File.Exists(Path.Combine(SrvFldr, "SV04", "dos.txt"))))
+            Assert.Single(Directory.GetFiles(Path.Combine(Bas, "BAK"), "SV04_Env_*.zip"))
+            Assert.Empty(Directory.GetFiles(Tmp_))
+        End Using
+    End Sub
+End Class
