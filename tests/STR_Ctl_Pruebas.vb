@@ -26,7 +26,7 @@ Public Class STR_Ctl_Pruebas
     End Sub
 
     <Fact>
-    Sub Buscar_llena_los_datos_del_ID_escrito_en_otro_caso()
+    Sub Buscar_llena_los_datos_del_ID_escrito_en_otro_caso_y_sin_ID_deja_los_anteriores()
         File.Delete(ArchCfg)
         Using Frm As New STR_Ctl
             Frm.Show()
@@ -36,6 +36,15 @@ Public Class STR_Ctl_Pruebas
             Assert.Equal("http://127.0.0.1:8085/", Mbr(Frm, "txtURLSrv").Text)
             Assert.Equal("/tmp/STR/CD34", Mbr(Frm, "psFldrBas").SelPth)
             Assert.Equal(60D, Mbr(Frm, "upMin").Value)
+            Assert.Equal("Fuente de prueba CD34", Mbr(Frm, "lblNom").Text)
+
+            'Un ID que no está: quedan el servidor, la carpeta y el nombre; los minutos vuelven a 25
+            Mbr(Frm, "txtIdFte").Text = "zz99"
+            Mbr(Frm, "toolBscCfg").PerformClick()
+            Assert.Equal("ZZ99", Mbr(Frm, "txtIdFte").Text)
+            Assert.Equal("http://127.0.0.1:8085/", Mbr(Frm, "txtURLSrv").Text)
+            Assert.Equal("/tmp/STR/CD34", Mbr(Frm, "psFldrBas").SelPth)
+            Assert.Equal(25D, Mbr(Frm, "upMin").Value)
             Assert.Equal("Fuente de prueba CD34", Mbr(Frm, "lblNom").Text)
         End Using
     End Sub
