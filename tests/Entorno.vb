@@ -27,6 +27,7 @@ Public Class Entorno
     Sub Dispose() Implements IDisposable.Dispose
         Lsn.Close()
         If _CfgAnt Is Nothing Then File.Delete(ArchCfg) Else File.WriteAllBytes(ArchCfg, _CfgAnt)
+        Directory.Delete(Path.Combine(Path.GetTempPath(), "STR_Pruebas"), True)
     End Sub
 
     Public Shared Function Tmp() As String
