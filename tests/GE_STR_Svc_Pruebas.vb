@@ -93,10 +93,11 @@ Public Class GE_STR_Svc_Pruebas
     End Sub
 
     <Fact>
-    Sub Un_envio_fallido_queda_en_TMP_y_el_reenvio_lo_manda()
+    Sub Un_envio_fallido_deja_sus_archivos_en_TMP_y_el_proximo_los_manda_en_su_zip()
         'Como bajo el servicio: sin contexto que reciba el fin de los envíos
         SynchronizationContext.SetSynchronizationContext(Nothing)
-        Dim Bas As String = Tmp(), Tmp_ As String = Path.Combine(Bas, "TMP")
+        Dim Bas As String = Tmp(), Tmp_ As String = Path.Combine(Bas, "TMP"), Bak As String = Path.Combine(Bas, "BAK")
+        Dim Rec As String = Path.Combine(SrvFldr, "SV04")
         Cfg_Grd("SV04", Bas)
         Using Svc As New GE_STR_Svc
             File.WriteAllText(Path.Combine(Bas, "OUT", "uno.txt"), "uno")
@@ -109,15 +110,20 @@ Public Class GE_STR_Svc_Pruebas
             Finally
                 Lsn = STR_Srv.Srv_Ini(SrvFldr)
             End Try
-            Assert.True(File.Exists(Path.Combine(Tmp_, "uno.txt")))
-            Assert.True(File.Exists(Path.Combine(Tmp_, "dos.txt")))
-            Assert.Single(Directory.GetFiles(Tmp_, "SV04_Env_*.zip"))
-            Assert.Empty(Directory.GetFiles(Path.Combine(Bas, "BAK")))
+            Assert.Equal({"dos.txt", "uno.txt"}, Directory.GetFiles(Tmp_).Select(AddressOf Path.GetFileName).OrderBy(Function(N) N))
+            Assert.Empty(Directory.GetFiles(Bak))
 
-            'Cada 10 minutos: los zip que quedaron en TMP se envían de nuevo
+            'El próximo envío los manda en un zip propio, sin el zip fallido dentro
+            Llamar(Svc, "_TmrHro_Elapsed", Nothing, Nothing)
+            Assert.True(Esperar(Function() File.Exists(Path.Combine(Rec, "uno.txt")) AndAlso File.Exists(Path.Combine(Rec, "dos.txt"))))
+            Assert.Equal({"dos.txt", "uno.txt"}, Directory.GetFiles(Rec).Select(AddressOf Path.GetFileName).OrderBy(Function(N) N))
+            Assert.Empty(Directory.GetFiles(Tmp_))
+
+            'Cada 10 minutos: un zip que quedó en TMP (detenido durante un envío) se envía de nuevo
+            File.Move(Assert.Single(Directory.GetFiles(Bak)), Path.Combine(Tmp_, "SV04_Env_pendiente.zip"))
             Llamar(Svc, "_TmrChkEnv_Elapsed", Nothing, Nothing)
-            Assert.True(Esperar(Function() File.Exists(Path.Combine(SrvFldr, "SV04", "uno.txt")) AndAlso File.Exists(Path.Combine(SrvFldr, "SV04", "dos.txt"))))
-            Assert.Single(Directory.GetFiles(Path.Combine(Bas, "BAK"), "SV04_Env_*.zip"))
+            Assert.True(Esperar(Function() File.Exists(Path.Combine(Bak, "SV04_Env_pendiente.zip"))))
+            Assert.True(File.Exists(Path.Combine(SrvFldr, "Recibidos", "SV04_Env_pendiente.zip")))
             Assert.Empty(Directory.GetFiles(Tmp_))
         End Using
     End Sub

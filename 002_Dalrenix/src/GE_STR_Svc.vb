@@ -495,7 +495,7 @@ Public Class GE_STR_Svc
         If e.Error IsNot Nothing Then
             Msg_Log(String.Format("Error: {0}" & vbCrLf & "Archivo: {1}", e.Error.Message, _NomArchZipAct), EventLogEntryType.Error, "WebClt_UploadFileCompleted")
             ' si hay errores, borrar archivo .zip
-            Me.Archs_Brr({IO.Path.Combine(_FldrBas, _NomArchZipAct)})
+            Me.Archs_Brr({IO.Path.Combine(_FldrTmp, _NomArchZipAct)})
         Else
             ' Si todo salió bien 
             ' borrar archivos enviados y mover el .zip a la carpeta BAK
