@@ -52,6 +52,11 @@ Public Class Entorno
         Return If(File.Exists(Arch), File.ReadAllText(Arch), "")
     End Function
 
+    'Las entradas del registro de eventos guardado en la carpeta Log
+    Public Shared Function Log_Txt(ByVal Log As String) As String
+        Return String.Join(vbLf, Directory.GetFiles(Log, "*.log", SearchOption.AllDirectories).Select(AddressOf Leer))
+    End Function
+
     Private Const _BF As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 
     'Un control Friend WithEvents de un formulario

@@ -13,10 +13,6 @@ Public Class GE_STR_Svc_Pruebas
         Return Process.Start(Ini)
     End Function
 
-    Private Function Log_Txt(ByVal Log As String) As String
-        Return String.Join(vbLf, Directory.GetFiles(Log, "*.log", SearchOption.AllDirectories).Select(AddressOf Leer))
-    End Function
-
     Private Sub Senal(ByVal Svc As Process, ByVal Sen As String)
         Process.Start("kill", String.Format("-{0} {1}", Sen, Svc.Id)).WaitForExit()
     End Sub

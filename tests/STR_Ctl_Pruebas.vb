@@ -8,7 +8,7 @@ Public Class STR_Ctl_Pruebas
         File.Delete(ArchCfg)
         Using Frm As New STR_Ctl
             Frm.Show()
-            Assert.Equal("Nueva configuración creada.", Mbr(Frm, "lblMsg").Text)
+            Assert.Equal("Servicio Detenido", Mbr(Frm, "lblMsg").Text)
             Assert.Equal("", Mbr(Frm, "txtIdFte").Text)
         End Using
 
@@ -21,7 +21,7 @@ Public Class STR_Ctl_Pruebas
             Assert.Equal(7D, Mbr(Frm, "upMin").Value)
             Assert.Equal("Fuente AB12", Mbr(Frm, "lblNom").Text)
             Assert.Equal(GetType(STR_Ctl).Assembly.GetName().Version.ToString(), Mbr(Frm, "lblVer").Text)
-            Assert.Equal("Configuración cargada.", Mbr(Frm, "lblMsg").Text)
+            Assert.Equal("Servicio Detenido", Mbr(Frm, "lblMsg").Text)
         End Using
     End Sub
 
@@ -50,25 +50,39 @@ Public Class STR_Ctl_Pruebas
     End Sub
 
     <Fact>
-    Sub Los_botones_siguen_al_ID_Iniciar_muestra_el_error_y_Salir_cierra()
-        File.Delete(ArchCfg)
+    Sub Los_botones_siguen_al_ID_Iniciar_y_Detener_llevan_el_servicio_y_Salir_cierra()
+        Dim Log As String = Tmp(), LogAnt As String = Environment.GetEnvironmentVariable("MONO_EVENTLOG_TYPE")
+        Cfg_Grd("SC03", Tmp())
+        Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & Log)
         Dim Frm As New STR_Ctl
-        Frm.Show()
-        For Each Nom In {"toolIniSvc", "toolDetSvc", "toolBscCfg", "toolGrdCfg", "txtURLSrv", "upMin"}
-            Assert.False(Mbr(Frm, Nom).Enabled, Nom)
-        Next
+        Try
+            Frm.Show()
+            Mbr(Frm, "txtIdFte").Text = ""
+            For Each Nom In {"toolIniSvc", "toolDetSvc", "toolBscCfg", "toolGrdCfg", "txtURLSrv", "upMin"}
+                Assert.False(Mbr(Frm, Nom).Enabled, Nom)
+            Next
 
-        Mbr(Frm, "txtIdFte").Text = "AB12"
-        For Each Nom In {"toolIniSvc", "toolBscCfg", "toolGrdCfg", "txtURLSrv", "upMin"}
-            Assert.True(Mbr(Frm, Nom).Enabled, Nom)
-        Next
-        Assert.False(Mbr(Frm, "toolDetSvc").Enabled)
+            Mbr(Frm, "txtIdFte").Text = "SC03"
+            For Each Nom In {"toolIniSvc", "toolBscCfg", "toolGrdCfg", "txtURLSrv", "upMin"}
+                Assert.True(Mbr(Frm, Nom).Enabled, Nom)
+            Next
+            Assert.False(Mbr(Frm, "toolDetSvc").Enabled)
 
-        'Mono no tiene administrador de servicios: ServiceController.Start lanza NotImplementedException
-        Dim Msg = Responder(DialogResult.OK)
-        Mbr(Frm, "toolIniSvc").PerformClick()
-        Assert.True(Msg())
-        Assert.Equal("Error iniciado el servicio", Mbr(Frm, "lblMsg").Text)
+            'Iniciar corre GE_STR_Svc.exe, que registra "STR RIC", bajo mono-service
+            Mbr(Frm, "toolIniSvc").PerformClick()
+            Assert.Equal("Servicio iniciado.", Mbr(Frm, "lblMsg").Text)
+            Assert.True(Esperar(Function() Log_Txt(Log).Contains("STR Servicio Iniciado")))
+            Assert.True(Mbr(Frm, "toolDetSvc").Enabled)
+            Assert.False(Mbr(Frm, "toolIniSvc").Enabled)
+
+            Mbr(Frm, "toolDetSvc").PerformClick()
+            Assert.Equal("Servicio Detenido.", Mbr(Frm, "lblMsg").Text)
+            Assert.Contains("STR Servicio Detenido", Log_Txt(Log))
+            Assert.True(Mbr(Frm, "toolIniSvc").Enabled)
+        Finally
+            Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", LogAnt)
+            Process.Start("pkill", "-f STR_RIC.lock").WaitForExit()
+        End Try
 
         Mbr(Frm, "toolSal").PerformClick()
         Assert.True(Frm.IsDisposed)
