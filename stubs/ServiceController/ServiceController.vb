@@ -43,8 +43,9 @@ Namespace Global.System.ServiceProcess
         End Sub
 
         Public Sub Start()
-            Dim Ini As New ProcessStartInfo("mono-service", String.Format("-l:{0} {1}", _ArchLck, Path.GetFileName(Prg_Bsc())))
-            Ini.WorkingDirectory = Path.GetDirectoryName(_Prg)
+            Dim Prg As String = Prg_Bsc()
+            Dim Ini As New ProcessStartInfo("mono-service", String.Format("-l:{0} {1}", _ArchLck, Path.GetFileName(Prg)))
+            Ini.WorkingDirectory = Path.GetDirectoryName(Prg)
             Ini.UseShellExecute = False
             Process.Start(Ini).WaitForExit()
         End Sub
