@@ -33,7 +33,7 @@ Public Class GE_STR_Svc_Pruebas
         Dim Svc As Process = Svc_Ini(Log)
         Try
             Assert.True(Esperar(Function() Log_Txt(Log).Contains("STR Servicio Iniciado")))
-            Assert.Contains(String.Format("Parámetros: GS01, {0}, 180000, http://127.0.0.1:8085/", Bas), Log_Txt(Log))
+            Assert.Contains(String.Format("Parámetros: GS01, {0}, 300000, http://127.0.0.1:8085/", Bas), Log_Txt(Log))
             For Each Sub_ In {"BAK", "OUT", "TMP"}
                 Assert.True(Directory.Exists(Path.Combine(Bas, Sub_)), Sub_)
             Next

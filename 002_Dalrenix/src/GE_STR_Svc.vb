@@ -136,7 +136,7 @@ Public Class GE_STR_Svc
             _IDFte = _CfgRc.IDFte
             _URLSrv = _CfgRc.URLSvr
             _FldrBas = _CfgRc.FldrBas
-            _MinTmrInterval = _CfgRc.MinTmrItv * 36000
+            _MinTmrInterval = _CfgRc.MinTmrItv * 60000
 
             ' Configuraciones de Timers
             _TmrNtf.Interval = _MinTmrInterval
