@@ -69,21 +69,22 @@ Public Class Entorno
         Obj.GetType().GetMethod(Nom, _BF).Invoke(Obj, Args)
     End Sub
 
-    'Contesta Res al próximo MsgBox de este hilo; la función dice si hubo uno
-    Public Shared Function Responder(ByVal Res As DialogResult) As Func(Of Boolean)
-        Dim Hubo As Boolean = False
+    'Contesta Res, en orden, a los próximos MsgBox de este hilo; la función dice si los hubo
+    Public Shared Function Responder(ParamArray Res() As DialogResult) As Func(Of Boolean)
+        Dim Hubo As Integer = 0, Ult As Form = Nothing
         Dim Tmr As New Timer With {.Interval = 100}
         AddHandler Tmr.Tick, Sub()
                                  For Each Frm As Form In Application.OpenForms
-                                     If Frm.Modal Then
-                                         Tmr.Stop()
-                                         Hubo = True
-                                         Frm.DialogResult = Res
+                                     If Frm.Modal AndAlso Frm IsNot Ult Then
+                                         Ult = Frm
+                                         Frm.DialogResult = Res(Hubo)
+                                         Hubo += 1
+                                         If Hubo = Res.Length Then Tmr.Stop()
                                          Exit For
                                      End If
                                  Next
                              End Sub
         Tmr.Start()
-        Return Function() Hubo
+        Return Function() Hubo = Res.Length
     End Function
 End Class

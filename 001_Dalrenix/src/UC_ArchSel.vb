@@ -13,8 +13,7 @@ Public Class UC_ArchSel
             Return _Arch
         End Get
         Set(ByVal Arch As String)
-            ' Typed text is not copied back here, so SelArch keeps the last value set or picked in
-            ' the dialog.
+            ' Typed text that names an existing file is copied back when the text box validates.
             _Arch = Arch
             txtArch.Text = _Arch
         End Set
@@ -61,8 +60,12 @@ Public Class UC_ArchSel
 
     Private Sub txtArch_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtArch.Validated
         If txtArch.Text = String.Empty Then Exit Sub
-        ' A non-empty path that is not an existing file throws here, before ArchChg is raised.
-        If Not System.IO.File.Exists(txtArch.Text) Then Throw New System.IO.FileNotFoundException
+        ' A non-empty path that is not an existing file is told in a message, and ArchChg is not raised.
+        If Not System.IO.File.Exists(txtArch.Text) Then
+            MsgBox(String.Format("El archivo {0}, no existe.", txtArch.Text), MsgBoxStyle.Exclamation, txtArch.Text)
+            Exit Sub
+        End If
+        _Arch = txtArch.Text
         RaiseEvent ArchChg()
     End Sub
 

@@ -1,15 +1,14 @@
 Public Class UC_PthSel
     Event FldrChg()
     Private Sub Scr_Mdo()
-        ' Sets the open button by text length alone, so a text change can enable it even while
-        ' Enabled is False.
-        cmdAbrFldr.Enabled = txtFldr.Text.Length > 0
+        ' Enables the open button only while the control is enabled and there is text.
+        cmdAbrFldr.Enabled = _Enabled AndAlso txtFldr.Text.Length > 0
     End Sub
     Private Sub Fldr_Cre(ByVal Fldr As String)
         Try
             System.IO.Directory.CreateDirectory(Fldr)
         Catch ex As Exception
-            Throw ex
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Fldr)
         End Try
     End Sub
     Private Sub cmdAbrFldr_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAbrFldr.Click
@@ -18,13 +17,18 @@ Public Class UC_PthSel
             .FileName = txtFldr.Text
             .UseShellExecute = True
         End With
-        Shl.Start()
+        Try
+            Shl.Start()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, txtFldr.Text)
+        Finally
+            Shl.Dispose()
+        End Try
     End Sub
     Dim _Fldr As String
     Private Sub cmdCmbFldr_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCmbFldr.Click
         Dim FldrBrsDlg As New System.Windows.Forms.FolderBrowserDialog
-        ' Opens the dialog at the last folder set or chosen. Text typed by hand is never copied
-        ' into _Fldr.
+        ' Opens the dialog at the last folder set, chosen or typed.
         FldrBrsDlg.SelectedPath = _Fldr
         FldrBrsDlg.ShowNewFolderButton = True
         Dim SelDlg As DialogResult = FldrBrsDlg.ShowDialog
@@ -33,6 +37,7 @@ Public Class UC_PthSel
             txtFldr.Text = _Fldr
             RaiseEvent FldrChg()
         End If
+        FldrBrsDlg.Dispose()
     End Sub
     Property SelPth() As String
         Get
@@ -51,7 +56,7 @@ Public Class UC_PthSel
         Set(ByVal Val As Boolean)
             _Enabled = Val
             txtFldr.Enabled = _Enabled
-            cmdAbrFldr.Enabled = _Enabled
+            Scr_Mdo()
             cmdCmbFldr.Enabled = _Enabled
         End Set
     End Property
@@ -69,6 +74,7 @@ Public Class UC_PthSel
             End If
         End If
         ' Raised whether or not the folder exists or was created, including after No or Cancel.
+        _Fldr = txtFldr.Text
         RaiseEvent FldrChg()
     End Sub
     Sub New()
