@@ -19,7 +19,19 @@ Public Class GE_STR_Svc_Pruebas
 
     <Fact>
     Sub Arranca_con_la_configuracion_que_guardo_el_panel()
-        Dim Bas As String = Tmp(), Log As String = Tmp()
+        Dim Bas As String = Tmp(), Log As String = Tmp(), LogSin As String = Tmp()
+
+        'Sin Cfg.xml no hay fuente: el inicio lo dice y se detiene
+        File.Delete(ArchCfg)
+        Dim SvcSin As Process = Svc_Ini(LogSin)
+        Try
+            Assert.True(Esperar(Function() Log_Txt(LogSin).Contains("STR Servicio Detenido")))
+            Assert.Contains("Problema iniciando el servicio: No se encontro ID para la fuente", Log_Txt(LogSin))
+            Assert.DoesNotContain("STR Servicio Iniciado", Log_Txt(LogSin))
+        Finally
+            If Not SvcSin.HasExited Then SvcSin.Kill()
+        End Try
+
         Using Frm As New STR_Ctl
             Frm.Show()
             Mbr(Frm, "txtIdFte").Text = "GS01"
@@ -85,6 +97,31 @@ Public Class GE_STR_Svc_Pruebas
             Llamar(Svc, "_TmrNtf_Elapsed", Nothing, Nothing)
             Assert.True(Esperar(Function() Leer(Path.Combine(SrvFldr, "MsgGrd.log")).Contains(
                 String.Join(vbTab, "SV03", "2000", "Fuente activa SV03."))))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub Los_envios_no_se_cruzan_y_un_cambio_sin_nada_que_enviar_no_frena_los_siguientes()
+        SynchronizationContext.SetSynchronizationContext(Nothing)
+        Dim Bas As String = Tmp(), Out As String = Path.Combine(Bas, "OUT"), Bak As String = Path.Combine(Bas, "BAK")
+        Dim Rec As String = Path.Combine(SrvFldr, "SV05")
+        Cfg_Grd("SV05", Bas)
+        Using Svc As New GE_STR_Svc
+            'Un segundo envío mientras sale el primero no toma el zip ni los archivos de aquel
+            File.WriteAllText(Path.Combine(Out, "uno.txt"), "uno")
+            Llamar(Svc, "_TmrHro_Elapsed", Nothing, Nothing)
+            Llamar(Svc, "_TmrHro_Elapsed", Nothing, Nothing)
+            Assert.True(Esperar(Function() File.Exists(Path.Combine(Rec, "uno.txt"))))
+            Thread.Sleep(3000)
+            Assert.Equal({"uno.txt"}, Directory.GetFiles(Rec).Select(AddressOf Path.GetFileName))
+            Assert.Single(Directory.GetFiles(Bak))
+            Assert.Empty(Directory.GetFiles(Path.Combine(Bas, "TMP")))
+
+            'Un cambio en OUT que no deja nada que enviar no hace pasar por alto el siguiente
+            Llamar(Svc, "FW_ArchCmb", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Created, Out, "ido.txt"))
+            File.WriteAllText(Path.Combine(Out, "dos.txt"), "dos")
+            Llamar(Svc, "FW_ArchCmb", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Created, Out, "dos.txt"))
+            Assert.True(Esperar(Function() File.Exists(Path.Combine(Rec, "dos.txt"))))
         End Using
     End Sub
 

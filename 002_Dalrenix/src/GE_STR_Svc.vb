@@ -191,6 +191,7 @@ Public Class GE_STR_Svc
             Msg_Log(String.Format("Buscando configuración para el ID:{0}", _CfgRc.IDFte), EventLogEntryType.Information, "OnStart")
             Cfg_Bsc(_IDFte, _CfgRc, Ierr, True)
         End If
+        If Ierr Is Nothing AndAlso _FSW Is Nothing Then Ierr = New Exception("No se encontro ID para la fuente")
 
         If Ierr Is Nothing Then
             Msg_Log(String.Format("STR Servicio Iniciado. " & vbCrLf & "Parámetros: {0}, {1}, {2}, {3} ", _IDFte, _FldrBas, _MinTmrInterval, _URLSrv), EventLogEntryType.Information, "OnStart")
@@ -213,7 +214,7 @@ Public Class GE_STR_Svc
     End Sub
 
     Protected Overrides Sub OnStop()
-        _FSW.EnableRaisingEvents = False
+        If _FSW IsNot Nothing Then _FSW.EnableRaisingEvents = False
         Msg_Log("STR Servicio Detenido", EventLogEntryType.Information, "OnStop")
     End Sub
 
@@ -230,6 +231,8 @@ Public Class GE_STR_Svc
         _FSW.EnableRaisingEvents = True
 
         Msg_Log("STR Servicio Continuando", EventLogEntryType.Information, "OnContinue")
+        If _SkpArchCmb = True Then Exit Sub
+        _SkpArchCmb = True
         Env_Pro()
     End Sub
 
@@ -296,6 +299,7 @@ Public Class GE_STR_Svc
         Dim FldrTMP_Lcl As String
         Dim Sbl As New System.Text.StringBuilder()
         Dim ArchPen As String
+        If _SkpArchCmb = True Then Exit Sub
         ' obtener los archivos .TMP de la carpeta _FldrTmp
         Try
 
@@ -376,6 +380,7 @@ Public Class GE_STR_Svc
             Msg_Log(ex.Message, EventLogEntryType.Error, "Env_Pro")
             Env_Msg(_IDFte, wenRC_TipEvn_Enum.Fte_Ntf, String.Format("ERROR: {0}", ex.Message))
             _EsEnv = False
+            _SkpArchCmb = False
             Exit Sub
         End Try
 
@@ -394,6 +399,7 @@ Public Class GE_STR_Svc
         If CntA = 0 Then
             Msg_Log("Nada que enviar", EventLogEntryType.Information)
             _EsEnv = False
+            _SkpArchCmb = False
             Exit Sub
         End If
 
@@ -412,6 +418,7 @@ Public Class GE_STR_Svc
         Catch ex As Exception
             Msg_Log(ex.Message, EventLogEntryType.Error, "Env_Pro")
             Env_Msg(_IDFte, wenRC_TipEvn_Enum.Fte_Ntf, String.Format("ERROR: {0}", ex.Message))
+            _SkpArchCmb = False
         Finally
             _EsEnv = False
         End Try
@@ -424,7 +431,7 @@ Public Class GE_STR_Svc
         _SkpArchCmb = True
 
         System.Threading.Thread.Sleep(5000)
-        Msg_Log(String.Format("Archivo cambiado {0}", Path.Combine(e.FullPath, e.Name)), EventLogEntryType.Information)
+        Msg_Log(String.Format("Archivo cambiado {0}", e.FullPath), EventLogEntryType.Information)
 
 
         ' Debemos evitar que mientras se este procesando se llame otra vez a esta rutina
@@ -442,6 +449,8 @@ Public Class GE_STR_Svc
                     _EsEnv = False
                 End Try
 
+            Case Else
+                _SkpArchCmb = False
         End Select
 
     End Sub
@@ -474,6 +483,7 @@ Public Class GE_STR_Svc
         If Not e.Error Is Nothing Then
             Msg_Log(String.Format("Error: {0}", e.Error.Message), EventLogEntryType.Error, "WebClt_DownloadStringCompleted")
         End If
+        CType(sender, WebClient).Dispose()
     End Sub
 
 
@@ -521,6 +531,7 @@ Public Class GE_STR_Svc
         Msg_Log(String.Format("Encendiendo monitoreo de {0}", _FldrOut), EventLogEntryType.Information)
 
         Msg_Log("Fin Envio", EventLogEntryType.Information)
+        CType(sender, WebClient).Dispose()
     End Sub
 
     '------------------------------- Evento de Envio de Archivos a Través de Internet Fin -------------------
@@ -586,10 +597,10 @@ Public Class GE_STR_Svc
                 End If
             End If
 
+            CfgRc.MinTmrItv = CInt(EMin)
             CfgRc.IDFte = IDFteChk
             CfgRc.URLSvr = Srv
             CfgRc.FldrBas = EFldrBas
-            CfgRc.MinTmrItv = CInt(EMin)
             CfgRc.Nom = ENom
 
         Catch ex As Exception
@@ -624,7 +635,7 @@ Public Class GE_STR_Svc
     '------------------------------- Caracteristicas de mensajes para enviar al servidor de STR. Mensajes de Notificación Fin -------------------
     Private Sub Env_Msg(ByVal IdFte As String, ByVal TipEvnRc As wenRC_TipEvn_Enum, ByVal Msg As String)
         Dim App As New WebClient
-        Dim ParMsg As String = String.Format("?IDRc={0}&TipEvnRc={1}&Msg={2}", IdFte, 2000, Msg)
+        Dim ParMsg As String = String.Format("?IDRc={0}&TipEvnRc={1}&Msg={2}", IdFte, 2000, System.Uri.EscapeDataString(Msg))
         Dim SvcUri As String = String.Format("{0}MsgGrd.ashx{1}", _URLSrv, ParMsg)
 
         Msg_Log(String.Format("Mensaje: {0}", SvcUri.ToString), EventLogEntryType.Information)
@@ -640,6 +651,7 @@ Public Class GE_STR_Svc
         If Not e.Error Is Nothing Then
             Msg_Log(String.Format("Error: WebCltMsg_DownloadStringCompleted {0}", e.Error.Message), EventLogEntryType.Information)
         End If
+        CType(sender, WebClient).Dispose()
     End Sub
     '------------------------------- Caracteristicas de mensajes para enviar al servidor de STR. Mensajes de Notificación Fin -------------------
 
@@ -686,6 +698,8 @@ Public Class GE_STR_Svc
         _TmrHro.Start()
 
         Msg_Log("Ejecutando envios de Primera vez", EventLogEntryType.Information)
+        If _SkpArchCmb = True Then Exit Sub
+        _SkpArchCmb = True
         Env_Pro()
     End Sub
 
@@ -694,6 +708,8 @@ Public Class GE_STR_Svc
                        Handles _TmrHro.Elapsed ' Verifica revision cada hora
         Msg_Log("Ejecutando envios de Cada hora", EventLogEntryType.Information)
 
+        If _SkpArchCmb = True Then Exit Sub
+        _SkpArchCmb = True
         Env_Pro()
     End Sub
     '----------------------- Eventos de Timers Fin -------------------
