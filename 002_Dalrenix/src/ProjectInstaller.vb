@@ -59,10 +59,9 @@ Imports System.ServiceProcess
     End Sub
 
     ''' <summary>
-    ''' Raised when the process installer finishes; it is listed first in Installers, so this runs
-    ''' before the service itself is registered.
+    ''' Raised when the service installer finishes, so the service is already registered.
     ''' </summary>
-    Private Sub GE_STR_ProcessInstaller_AfterInstall(ByVal sender As System.Object, ByVal e As System.Configuration.Install.InstallEventArgs) Handles GE_STR_ProcessInstaller.AfterInstall
+    Private Sub GE_STR_Installer_AfterInstall(ByVal sender As System.Object, ByVal e As System.Configuration.Install.InstallEventArgs) Handles GE_STR_Installer.AfterInstall
         ' Empty beforehand so the error text has a value even if building the path throws.
         Dim s_MiPrg As String = ""
         ' Any failure is only shown in a message box and swallowed, so installation does not roll
