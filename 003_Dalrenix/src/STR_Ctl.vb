@@ -162,9 +162,11 @@ Public Class STR_Ctl
             StMsg_Set("Iniciando servicio...")
 
             _STRSvc.Start()
+            Dim Lim As Date = Now.AddSeconds(30)
 
             'Esperar a que comience
             While _STRSvc.Status <> ServiceControllerStatus.Running
+                If Now > Lim Then Throw New System.TimeoutException
                 Threading.Thread.Sleep(100)
 
                 StMsg_Set("Servicio iniciado.")
@@ -192,9 +194,11 @@ Public Class STR_Ctl
             ' Stop throws when the service cannot be stopped. The message box below shows the
             ' reason.
             _STRSvc.Stop()
+            Dim Lim As Date = Now.AddSeconds(30)
 
             'Esperar a que se detenga
             While _STRSvc.Status <> ServiceControllerStatus.Stopped
+                If Now > Lim Then Throw New System.TimeoutException
                 ' Polling here is every 500 ms.
                 Threading.Thread.Sleep(500)
 
@@ -412,13 +416,12 @@ Public Class STR_Ctl
             End If
 
             'Cargar los datos
+            ' With no match, CfgRc gets the upper-cased ID, empty Srv, Bas and Nom, and an
+            ' interval of 25. If Min is not numeric, CInt throws before any field is overwritten.
+            CfgRc.MinTmrItv = CInt(MinTmrItv)
             CfgRc.IDFte = IDFteUpp
             CfgRc.URLSvr = SrvSlr
             CfgRc.FldrBas = RutFld
-            ' With no match, CfgRc gets the upper-cased ID, empty Srv, Bas and Nom, and an
-            ' interval of 25. If Min is not numeric, CInt throws after IDFte, URLSvr and FldrBas
-            ' were already overwritten, and Nom keeps its old value.
-            CfgRc.MinTmrItv = CInt(MinTmrItv)
             CfgRc.Nom = NomFte
 
         Catch ex As Exception
