@@ -206,9 +206,7 @@ Public Class GE_STR_Svc
             _TmrEsPrm.Enabled = True
             _TmrEsPrm.Start()
         Else
-            With Fechafin.Subtract(FechaIni)
-                Msg_Log(String.Format("Problema iniciando el servicio: {0} ", Ierr.Message), EventLogEntryType.Information, "OnStart")
-            End With
+            Msg_Log(String.Format("Problema iniciando el servicio: {0} ", Ierr.Message), EventLogEntryType.Information, "OnStart")
             Me.Stop()
         End If
     End Sub
@@ -259,17 +257,14 @@ Public Class GE_STR_Svc
 
     Private Sub Arch_Env(ByVal NomArch As String)
         Dim AppClt As New WebClient
-        Dim ArchAEnv As String
         Dim UriRes As New Uri(_URLSrv & "Handler.ashx")
 
-        ArchAEnv = NomArch
-
-        Msg_Log(String.Format("Enviando {0} a {1}.", ArchAEnv, UriRes.AbsoluteUri), EventLogEntryType.Information, "Arch_Env")
+        Msg_Log(String.Format("Enviando {0} a {1}.", NomArch, UriRes.AbsoluteUri), EventLogEntryType.Information, "Arch_Env")
 
         AddHandler AppClt.UploadProgressChanged, AddressOf WebClt_UploadProgressChanged
         AddHandler AppClt.UploadFileCompleted, AddressOf WebClt_UploadFileCompleted
         AppClt.UseDefaultCredentials = True
-        AppClt.UploadFileAsync(UriRes, "POST", ArchAEnv)
+        AppClt.UploadFileAsync(UriRes, "POST", NomArch)
     End Sub
 
     Private Sub Arch_Mov(ByVal Arch As String, ByVal FldrDst As String)
@@ -297,7 +292,6 @@ Public Class GE_STR_Svc
         Dim ArchLstZip As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
         Dim Ierr As System.Exception = Nothing
         Dim FldrTMP_Lcl As String
-        Dim Sbl As New System.Text.StringBuilder()
         Dim ArchPen As String
         If _SkpArchCmb = True Then Exit Sub
         ' obtener los archivos .TMP de la carpeta _FldrTmp
@@ -348,7 +342,6 @@ Public Class GE_STR_Svc
     Private Sub Env_Pro()
         ' obtener lista de archivos en la carpeta OUT
         Dim ArchEnv As String
-        Dim Cnt As New Collection
         Dim CntA As Integer = 0
         Dim FldrOutLcl As String
         Dim FldrTmpLcl As String
@@ -463,13 +456,11 @@ Public Class GE_STR_Svc
 
     Private Function Fldr_Chk(ByVal Fldr As String, ByRef Ierr As Exception) As String
         ' Validar Carpeta FldrBas
-        Dim FldrAuxI As System.IO.DirectoryInfo
-
         If System.IO.Directory.Exists(Fldr) Then Return Fldr
 
         If Not System.IO.Directory.Exists(Fldr) Then
             Try
-                FldrAuxI = System.IO.Directory.CreateDirectory(Fldr)
+                System.IO.Directory.CreateDirectory(Fldr)
                 Return Fldr
             Catch ex As Exception
                 Ierr = ex
@@ -495,7 +486,6 @@ Public Class GE_STR_Svc
 
     ' Evento de envio completado
     Private Sub WebClt_UploadFileCompleted(ByVal sender As Object, ByVal e As System.Net.UploadFileCompletedEventArgs)
-        Dim Ierr As Exception = Nothing
         Dim NomArchRcz As String
 
         ' Si se cancelo
@@ -613,8 +603,8 @@ Public Class GE_STR_Svc
         Dim Cfg As New GERc_Cfg
         ' si existe el archivo de configuración lo carga
         If File.Exists(NomArchCfg) Then
-            Cfg = Cfg.Dsz(_NomArchCFG)
-            Msg_Log(String.Format("Configuración cargada desde {0}", _NomArchCFG), EventLogEntryType.Information)
+            Cfg = Cfg.Dsz(NomArchCfg)
+            Msg_Log(String.Format("Configuración cargada desde {0}", NomArchCfg), EventLogEntryType.Information)
             Return Cfg
         End If
         ' si no hay archivo de configuración lo crea
@@ -635,10 +625,10 @@ Public Class GE_STR_Svc
     '------------------------------- Caracteristicas de mensajes para enviar al servidor de STR. Mensajes de Notificación Fin -------------------
     Private Sub Env_Msg(ByVal IdFte As String, ByVal TipEvnRc As wenRC_TipEvn_Enum, ByVal Msg As String)
         Dim App As New WebClient
-        Dim ParMsg As String = String.Format("?IDRc={0}&TipEvnRc={1}&Msg={2}", IdFte, 2000, System.Uri.EscapeDataString(Msg))
+        Dim ParMsg As String = String.Format("?IDRc={0}&TipEvnRc={1}&Msg={2}", IdFte, CInt(TipEvnRc), System.Uri.EscapeDataString(Msg))
         Dim SvcUri As String = String.Format("{0}MsgGrd.ashx{1}", _URLSrv, ParMsg)
 
-        Msg_Log(String.Format("Mensaje: {0}", SvcUri.ToString), EventLogEntryType.Information)
+        Msg_Log(String.Format("Mensaje: {0}", SvcUri), EventLogEntryType.Information)
         AddHandler App.DownloadStringCompleted, AddressOf WebCltMsg_DownloadStringCompleted
         Dim Uri As New Uri(SvcUri)
 
