@@ -50,7 +50,6 @@ Public Class STR_Ctl
         _NomArchCFG = IO.Path.Combine(_NomFldrApp, "Cfg.xml")
 
         'Inicializo la configuración
-        _CfgRc = New GERc_Cfg
         _CfgRc = Cfg_Crg(_NomArchCFG)
 
         'Inicializo el servicio
@@ -146,7 +145,7 @@ Public Class STR_Ctl
 
         Scr_Mdo()
 
-        lblVer.Text = String.Format("{0}", My.Application.Info.Version.ToString)
+        lblVer.Text = My.Application.Info.Version.ToString
 
     End Sub
 
@@ -348,11 +347,11 @@ Public Class STR_Ctl
         Dim RutFld As String = "" 'Ruta de la carpeta base
         Dim MinTmrItv As String = "25" 'Verificación del contenido de la carpeta, en minutos
         Dim IDFteUpp As String 'IDFte en mayúscula
-        Dim SetChk As Boolean = False 'Establece si hay o no cfg
+        Dim EncFte As Boolean = False 'Establece si hay o no cfg
         Dim NomFte As String = "" 'Nombre de la fuente
 
         'Cargar los datos en memoria
-        Dim SrvSlr As String = "" 'Servidor del STR
+        Dim SrvSTR As String = "" 'Servidor del STR
 
         Dim Doc As XmlDocument
         Dim lst As XmlNodeList
@@ -394,17 +393,17 @@ Public Class STR_Ctl
                 ' or Min attribute throws before any field is copied.
                 If Nod.Attributes("ID").InnerText.ToUpper = IDFteUpp Then
                     'Encontrado
-                    SrvSlr = Nod.Attributes("Srv").InnerText
+                    SrvSTR = Nod.Attributes("Srv").InnerText
                     NomFte = Nod.Attributes("Nom").InnerText
                     RutFld = Nod.Attributes("Bas").InnerText
                     MinTmrItv = Nod.Attributes("Min").InnerText
-                    SetChk = True
+                    EncFte = True
                     Exit For
                 End If
             Next
 
             If EsNtf Then
-                If SetChk Then
+                If EncFte Then
                     Dim txtMsg As String = String.Format("Parámetros encontrados para {0}...", IDFteUpp)
                     Msg_Log(txtMsg)
                     StMsg_Set(txtMsg)
@@ -420,7 +419,7 @@ Public Class STR_Ctl
             ' interval of 25. If Min is not numeric, CInt throws before any field is overwritten.
             CfgRc.MinTmrItv = CInt(MinTmrItv)
             CfgRc.IDFte = IDFteUpp
-            CfgRc.URLSvr = SrvSlr
+            CfgRc.URLSvr = SrvSTR
             CfgRc.FldrBas = RutFld
             CfgRc.Nom = NomFte
 
@@ -440,15 +439,12 @@ Public Class STR_Ctl
 
         'Si existe el archivo de configuración, lo cargo
         If IO.File.Exists(NomArchCfg) Then
-            Cfg_Crg = Cfg_Crg.Dsz(_NomArchCFG)
+            Cfg_Crg = Cfg_Crg.Dsz(NomArchCfg)
             StMsg_Set("Configuración cargada.")
             Exit Function
         End If
 
         StMsg_Set("Nueva configuración creada.")
-
-        'Crear configuración nueva
-        Cfg_Crg = New GERc_Cfg
 
     End Function
 
