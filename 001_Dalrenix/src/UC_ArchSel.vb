@@ -30,7 +30,6 @@ Public Class UC_ArchSel
     End Property
     Sub New()
         InitializeComponent()
-        DlgFileOpen = New System.Windows.Forms.OpenFileDialog
         Enabled = True
         ToolTip1.SetToolTip(cmdCmbArch, "Cambiar archivo")
     End Sub

@@ -66,9 +66,7 @@ Public Class UC_PthSel
         Dim Res As MsgBoxResult
 
         If Not System.IO.Directory.Exists(txtFldr.Text) Then
-            ' The styles add up: AbortRetryIgnore 2 + OkCancel 1 + Question 32 = 35, which is
-            ' YesNoCancel with Question, so Yes is a possible answer.
-            Res = MsgBox(Msg, MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.Question + MsgBoxStyle.OkCancel, txtFldr.Text)
+            Res = MsgBox(Msg, MsgBoxStyle.YesNoCancel + MsgBoxStyle.Question, txtFldr.Text)
             If Res = MsgBoxResult.Yes Then
                 Fldr_Cre(txtFldr.Text)
             End If
